@@ -90,13 +90,13 @@ Public Class DBClass
             cmd.Parameters.Add("@BioDataISO1", MySql.Data.MySqlClient.MySqlDbType.Blob).Value = BioDataISO1
             cmd.Parameters.Add("@BioDataANSII1", MySql.Data.MySqlClient.MySqlDbType.Blob).Value = BioDataANSII1
             cmd.Parameters.Add("@BioDataISO2", MySql.Data.MySqlClient.MySqlDbType.Blob).Value = BioDataISO2
-            cmd.Parameters.Add("@BioDataANSII2", MySql.Data.MySqlClient.MySqlDbType.Blob).Value = BioDataANSII1
+            cmd.Parameters.Add("@BioDataANSII2", MySql.Data.MySqlClient.MySqlDbType.Blob).Value = BioDataANSII2
             cmd.Parameters.Add("@BioDataISO3", MySql.Data.MySqlClient.MySqlDbType.Blob).Value = BioDataISO3
-            cmd.Parameters.Add("@BioDataANSII3", MySql.Data.MySqlClient.MySqlDbType.Blob).Value = BioDataANSII1
+            cmd.Parameters.Add("@BioDataANSII3", MySql.Data.MySqlClient.MySqlDbType.Blob).Value = BioDataANSII3
             cmd.Parameters.Add("@BioDataISO4", MySql.Data.MySqlClient.MySqlDbType.Blob).Value = BioDataISO4
-            cmd.Parameters.Add("@BioDataANSII4", MySql.Data.MySqlClient.MySqlDbType.Blob).Value = BioDataANSII1
+            cmd.Parameters.Add("@BioDataANSII4", MySql.Data.MySqlClient.MySqlDbType.Blob).Value = BioDataANSII4
             cmd.Parameters.Add("@BioDataISO5", MySql.Data.MySqlClient.MySqlDbType.Blob).Value = BioDataISO5
-            cmd.Parameters.Add("@BioDataANSII5", MySql.Data.MySqlClient.MySqlDbType.Blob).Value = BioDataANSII1
+            cmd.Parameters.Add("@BioDataANSII5", MySql.Data.MySqlClient.MySqlDbType.Blob).Value = BioDataANSII5
             cmd.Parameters.Add("@username", MySql.Data.MySqlClient.MySqlDbType.VarChar).Value = username
             cmd.ExecuteNonQuery()
         End Using
@@ -122,13 +122,13 @@ Public Class DBClass
             cmd.Parameters.Add("@BioDataISO1", MySql.Data.MySqlClient.MySqlDbType.Blob).Value = BioDataISO1
             cmd.Parameters.Add("@BioDataANSII1", MySql.Data.MySqlClient.MySqlDbType.Blob).Value = BioDataANSII1
             cmd.Parameters.Add("@BioDataISO2", MySql.Data.MySqlClient.MySqlDbType.Blob).Value = BioDataISO2
-            cmd.Parameters.Add("@BioDataANSII2", MySql.Data.MySqlClient.MySqlDbType.Blob).Value = BioDataANSII1
+            cmd.Parameters.Add("@BioDataANSII2", MySql.Data.MySqlClient.MySqlDbType.Blob).Value = BioDataANSII2
             cmd.Parameters.Add("@BioDataISO3", MySql.Data.MySqlClient.MySqlDbType.Blob).Value = BioDataISO3
-            cmd.Parameters.Add("@BioDataANSII3", MySql.Data.MySqlClient.MySqlDbType.Blob).Value = BioDataANSII1
+            cmd.Parameters.Add("@BioDataANSII3", MySql.Data.MySqlClient.MySqlDbType.Blob).Value = BioDataANSII3
             cmd.Parameters.Add("@BioDataISO4", MySql.Data.MySqlClient.MySqlDbType.Blob).Value = BioDataISO4
-            cmd.Parameters.Add("@BioDataANSII4", MySql.Data.MySqlClient.MySqlDbType.Blob).Value = BioDataANSII1
+            cmd.Parameters.Add("@BioDataANSII4", MySql.Data.MySqlClient.MySqlDbType.Blob).Value = BioDataANSII4
             cmd.Parameters.Add("@BioDataISO5", MySql.Data.MySqlClient.MySqlDbType.Blob).Value = BioDataISO5
-            cmd.Parameters.Add("@BioDataANSII5", MySql.Data.MySqlClient.MySqlDbType.Blob).Value = BioDataANSII1
+            cmd.Parameters.Add("@BioDataANSII5", MySql.Data.MySqlClient.MySqlDbType.Blob).Value = BioDataANSII5
             cmd.Parameters.Add("@acc_no", MySql.Data.MySqlClient.MySqlDbType.VarChar).Value = acc_no.ToString
             cmd.Parameters.Add("@app_code", MySql.Data.MySqlClient.MySqlDbType.VarChar).Value = app_code.ToString
             cmd.Parameters.Add("@updt", MySql.Data.MySqlClient.MySqlDbType.Date).Value = updt.ToString("yyyy-MM-dd")
@@ -157,13 +157,13 @@ Public Class DBClass
             sqlcmd.Parameters.Add("@BioDataISO1", MySql.Data.MySqlClient.MySqlDbType.Blob).Value = BioDataISO1
             sqlcmd.Parameters.Add("@BioDataANSII1", MySql.Data.MySqlClient.MySqlDbType.Blob).Value = BioDataANSII1
             sqlcmd.Parameters.Add("@BioDataISO2", MySql.Data.MySqlClient.MySqlDbType.Blob).Value = BioDataISO2
-            sqlcmd.Parameters.Add("@BioDataANSII2", MySql.Data.MySqlClient.MySqlDbType.Blob).Value = BioDataANSII1
+            sqlcmd.Parameters.Add("@BioDataANSII2", MySql.Data.MySqlClient.MySqlDbType.Blob).Value = BioDataANSII2
             sqlcmd.Parameters.Add("@BioDataISO3", MySql.Data.MySqlClient.MySqlDbType.Blob).Value = BioDataISO3
-            sqlcmd.Parameters.Add("@BioDataANSII3", MySql.Data.MySqlClient.MySqlDbType.Blob).Value = BioDataANSII1
+            sqlcmd.Parameters.Add("@BioDataANSII3", MySql.Data.MySqlClient.MySqlDbType.Blob).Value = BioDataANSII3
             sqlcmd.Parameters.Add("@BioDataISO4", MySql.Data.MySqlClient.MySqlDbType.Blob).Value = BioDataISO4
-            sqlcmd.Parameters.Add("@BioDataANSII4", MySql.Data.MySqlClient.MySqlDbType.Blob).Value = BioDataANSII1
+            sqlcmd.Parameters.Add("@BioDataANSII4", MySql.Data.MySqlClient.MySqlDbType.Blob).Value = BioDataANSII4
             sqlcmd.Parameters.Add("@BioDataISO5", MySql.Data.MySqlClient.MySqlDbType.Blob).Value = BioDataISO5
-            sqlcmd.Parameters.Add("@BioDataANSII5", MySql.Data.MySqlClient.MySqlDbType.Blob).Value = BioDataANSII1
+            sqlcmd.Parameters.Add("@BioDataANSII5", MySql.Data.MySqlClient.MySqlDbType.Blob).Value = BioDataANSII5
             sqlcmd.Parameters.Add("@acc_no", MySql.Data.MySqlClient.MySqlDbType.VarChar).Value = acc_no.ToString
             sqlcmd.Parameters.Add("@app_code", MySql.Data.MySqlClient.MySqlDbType.VarChar).Value = app_code.ToString
             sqlcmd.Parameters.Add("@updt", MySql.Data.MySqlClient.MySqlDbType.Date).Value = updt.ToString("yyyy-MM-dd")
@@ -197,16 +197,16 @@ Public Class DBClass
                 Dim UserDatas As New UserData()
                 UserDatas.ID = Convert.ToInt32(sdr.Item("no").ToString)
                 UserDatas.FullName = sdr.Item("username").ToString
-                UserDatas.BioDataISO1 = sdr.Item("BioDataISO1")
-                UserDatas.BioDataISO2 = sdr.Item("BioDataISO2")
-                UserDatas.BioDataISO3 = sdr.Item("BioDataISO3")
-                UserDatas.BioDataISO4 = sdr.Item("BioDataISO4")
-                UserDatas.BioDataISO5 = sdr.Item("BioDataISO5")
-                UserDatas.BioDataANSII1 = sdr.Item("BioDataANSII1")
-                UserDatas.BioDataANSII2 = sdr.Item("BioDataANSII2")
-                UserDatas.BioDataANSII3 = sdr.Item("BioDataANSII3")
-                UserDatas.BioDataANSII4 = sdr.Item("BioDataANSII4")
-                UserDatas.BioDataANSII5 = sdr.Item("BioDataANSII5")
+                UserDatas.BioDataISO1 = TryCast(sdr.Item("BioDataISO1"), Byte())
+                UserDatas.BioDataISO2 = TryCast(sdr.Item("BioDataISO2"), Byte())
+                UserDatas.BioDataISO3 = TryCast(sdr.Item("BioDataISO3"), Byte())
+                UserDatas.BioDataISO4 = TryCast(sdr.Item("BioDataISO4"), Byte())
+                UserDatas.BioDataISO5 = TryCast(sdr.Item("BioDataISO5"), Byte())
+                UserDatas.BioDataANSII1 = TryCast(sdr.Item("BioDataANSII1"), Byte())
+                UserDatas.BioDataANSII2 = TryCast(sdr.Item("BioDataANSII2"), Byte())
+                UserDatas.BioDataANSII3 = TryCast(sdr.Item("BioDataANSII3"), Byte())
+                UserDatas.BioDataANSII4 = TryCast(sdr.Item("BioDataANSII4"), Byte())
+                UserDatas.BioDataANSII5 = TryCast(sdr.Item("BioDataANSII5"), Byte())
                 userList.Add(UserDatas)
             End While
         End If
