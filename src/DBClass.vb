@@ -292,6 +292,7 @@ Public Class DBClass
             cmd.ExecuteNonQuery()
             conn.Close()
         Catch ex As Exception
+            conn.Close()
             If ex.Message = "Unable to connect to any of the specified MySQL hosts." Then
                 resp = 1
             Else
@@ -314,6 +315,7 @@ Public Class DBClass
                 Return False
             End If
         Catch ex As Exception
+            conn.Close()
             If ex.Message = "Unable to connect to any of the specified MySQL hosts." Then
                 resp = 1
                 MessageBox.Show("Server Can not be found", "Server Can not be found", MessageBoxButtons.OK, MessageBoxIcon.Error)
