@@ -554,7 +554,7 @@ Public Class DBClass
             Dim FileSize As UInt32
             Dim fs As New System.IO.MemoryStream
             PbPicture.Image.Save(fs, System.Drawing.Imaging.ImageFormat.Png)
-            Dim rawData As Byte() = fs.GetBuffer()
+            Dim rawData As Byte() = fs.ToArray()
             FileSize = fs.Length
             Dim mycomm As New MySqlCommand
             fs.Close()
@@ -588,7 +588,7 @@ Public Class DBClass
             Dim FileSize As UInt32
             Dim fs As New System.IO.MemoryStream
             Pbsign.Image.Save(fs, System.Drawing.Imaging.ImageFormat.Png)
-            Dim rawData As Byte() = fs.GetBuffer()
+            Dim rawData As Byte() = fs.ToArray()
             FileSize = fs.Length
             Dim mycomm As New MySqlCommand
             fs.Close()
