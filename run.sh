@@ -23,7 +23,7 @@ case "${1:-test}" in
   test)
     dotnet build tests -c Release
     cd tests/bin/Release/net48
-    xvfb-run -a mono "$(dotnet nuget locals global-packages -l | sed 's/^global-packages: //')"xunit.runner.console/2.9.3/tools/net48/xunit.console.exe DBClass.Tests.dll -parallel none ;;
+    xvfb-run -a mono "$(dotnet nuget locals global-packages -l | sed 's/^global-packages: //')"/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe DBClass.Tests.dll -parallel none ;;
   example)
     dotnet build example -c Release
     cd example/bin/Release/net48
