@@ -15,8 +15,7 @@ if ! mysqladmin ping >/dev/null 2>&1; then
   for i in $(seq 60); do mysqladmin ping >/dev/null 2>&1 && break; sleep 1; done
 fi
 mysql -e "CREATE DATABASE IF NOT EXISTS backend; CREATE USER IF NOT EXISTS 'backend'@'%' IDENTIFIED BY 'backend';
-  CREATE USER IF NOT EXISTS 'backend'@'localhost' IDENTIFIED BY 'backend';
-  GRANT ALL ON backend.* TO 'backend'@'%'; GRANT ALL ON backend.* TO 'backend'@'localhost';"
+  GRANT ALL ON backend.* TO 'backend'@'%';"
 mysql backend < src/schema.sql
 
 case "${1:-test}" in
