@@ -7,12 +7,6 @@ Public Class PictureTests
         Return bmp
     End Function
 
-    Private Shared Sub AssertPicture(ByVal width As Integer, ByVal image As Image)
-        Dim bmp = DirectCast(image, Bitmap)
-        Assert.Equal(New Size(width, 3), bmp.Size)
-        Assert.Equal(Color.Red.ToArgb(), bmp.GetPixel(1, 2).ToArgb())
-    End Sub
-
     <Fact>
     Sub PhotoAndSignInsertStorePngOfThePictureOnTheRowWithThatCode()
         Run("DROP TABLE IF EXISTS t_pic", "CREATE TABLE t_pic (app_code VARCHAR(10), acc_no VARCHAR(10), photo LONGBLOB, sign LONGBLOB)",
@@ -34,7 +28,9 @@ Public Class PictureTests
         Dim found As New PictureBox, missing As New PictureBox
         fetch(found, "1")
         fetch(missing, "9")
-        AssertPicture(width, found.Image)
+        Dim bmp = DirectCast(found.Image, Bitmap)
+        Assert.Equal(New Size(width, 3), bmp.Size)
+        Assert.Equal(Color.Red.ToArgb(), bmp.GetPixel(1, 2).ToArgb())
         Assert.Null(missing.Image)
     End Sub
 
