@@ -298,6 +298,7 @@ Public Class DBClass
             Else
                 resp = 0
             End If
+            Throw
         End Try
     End Sub
     Public Function exist(ByVal sql As String) As Boolean
@@ -346,7 +347,7 @@ Public Class DBClass
             da.Fill(ds)
             Return ds
         Catch ex As Exception
-
+            Throw
         End Try
         Return ds
     End Function
@@ -791,6 +792,7 @@ Public Class DBClass
             If Not inTxn AndAlso conn.State = ConnectionState.Open Then conn.Close()
 
         Catch
+            If Not inTxn Then conn.Close()
             Throw
         End Try
     End Sub

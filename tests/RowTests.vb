@@ -28,7 +28,7 @@ Public Class RowTests
     <Fact>
     Sub UpdatesChangeOnlyRowsMatchingEveryKeyAfterAFailedOne()
         NewTable("t_update", "'a','x','1','-'", "'a','x','2','-'", "'a','y','1','-'", "'b','x','1','-'")
-        db.update("update no_such_table set v = 'u0'")
+        Assert.Throws(Of MySqlException)(Sub() db.update("update no_such_table set v = 'u0'"))
         db.update("t_update", {"v"}, {"u1"}, "k1", "b")
         db.update2("t_update", {"v"}, {"u2"}, "k1", "a", "k2", "y")
         db.update3("t_update", {"v"}, {"u3"}, "k1", "a", "k2", "x", "k3", "2")
@@ -84,6 +84,7 @@ Public Class RowTests
         Assert.Equal({"r1", "r2"}, rows.Cast(Of DataRow).Select(Function(row) row("v").ToString()))
         Dim report = db.report_data("select v from t_data where k1 = 'b'", "bill")
         Assert.Equal("r2", report.Tables("bill").Rows(0)("v"))
+        Assert.Throws(Of MySqlException)(Function() db.data("select v from no_such_table"))
     End Sub
 
     <Fact>
@@ -109,6 +110,9 @@ Public Class RowTests
         db.exec("COMMIT")
         Assert.False(db.IsInTransaction)
         Assert.Equal("committed", Column("select v from t_exec"))
+        Assert.Throws(Of MySqlException)(Sub() db.exec("insert into no_such_table (v) values ('x')"))
+        db.insert("t_exec", {"v"}, {"after a failure"})
+        Assert.Equal("after a failure,committed", Column("select v from t_exec order by v"))
     End Sub
 
     <Fact>
