@@ -519,6 +519,7 @@ Public Class DBClass
         Else
 
             execute(sql)
+            msgKey = " Deleted"
             msg()
 
         End If
@@ -526,6 +527,7 @@ Public Class DBClass
     Overloads Sub delete7(ByVal sql As String)
 
         execute(sql)
+        msgKey = " Deleted"
         msg()
 
     End Sub
