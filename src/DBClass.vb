@@ -84,23 +84,24 @@ Public Class DBClass
         End Using
 
         strCon = DecryptText(encryptedText, passwordInput)
-        Dim conn As New MySql.Data.MySqlClient.MySqlConnection(strCon)
-        conn.Open()
-        Using cmd As New MySqlCommand("update user_acc SET  BioDataANSII1=@BioDataANSII1,BioDataISO1 = @BioDataISO1,BioDataANSII2=@BioDataANSII2,BioDataISO2 = @BioDataISO2,BioDataANSII3=@BioDataANSII3,BioDataISO3 = @BioDataISO3,BioDataANSII4=@BioDataANSII4,BioDataISO4 = @BioDataISO4,BioDataANSII5=@BioDataANSII5,BioDataISO5 = @BioDataISO5 where username =@username", conn)
-            cmd.Parameters.Add("@BioDataISO1", MySql.Data.MySqlClient.MySqlDbType.Blob).Value = BioDataISO1
-            cmd.Parameters.Add("@BioDataANSII1", MySql.Data.MySqlClient.MySqlDbType.Blob).Value = BioDataANSII1
-            cmd.Parameters.Add("@BioDataISO2", MySql.Data.MySqlClient.MySqlDbType.Blob).Value = BioDataISO2
-            cmd.Parameters.Add("@BioDataANSII2", MySql.Data.MySqlClient.MySqlDbType.Blob).Value = BioDataANSII2
-            cmd.Parameters.Add("@BioDataISO3", MySql.Data.MySqlClient.MySqlDbType.Blob).Value = BioDataISO3
-            cmd.Parameters.Add("@BioDataANSII3", MySql.Data.MySqlClient.MySqlDbType.Blob).Value = BioDataANSII3
-            cmd.Parameters.Add("@BioDataISO4", MySql.Data.MySqlClient.MySqlDbType.Blob).Value = BioDataISO4
-            cmd.Parameters.Add("@BioDataANSII4", MySql.Data.MySqlClient.MySqlDbType.Blob).Value = BioDataANSII4
-            cmd.Parameters.Add("@BioDataISO5", MySql.Data.MySqlClient.MySqlDbType.Blob).Value = BioDataISO5
-            cmd.Parameters.Add("@BioDataANSII5", MySql.Data.MySqlClient.MySqlDbType.Blob).Value = BioDataANSII5
-            cmd.Parameters.Add("@username", MySql.Data.MySqlClient.MySqlDbType.VarChar).Value = username
-            cmd.ExecuteNonQuery()
+        Using conn As New MySql.Data.MySqlClient.MySqlConnection(strCon)
+            conn.Open()
+            Using cmd As New MySqlCommand("update user_acc SET  BioDataANSII1=@BioDataANSII1,BioDataISO1 = @BioDataISO1,BioDataANSII2=@BioDataANSII2,BioDataISO2 = @BioDataISO2,BioDataANSII3=@BioDataANSII3,BioDataISO3 = @BioDataISO3,BioDataANSII4=@BioDataANSII4,BioDataISO4 = @BioDataISO4,BioDataANSII5=@BioDataANSII5,BioDataISO5 = @BioDataISO5 where username =@username", conn)
+                cmd.Parameters.Add("@BioDataISO1", MySql.Data.MySqlClient.MySqlDbType.Blob).Value = BioDataISO1
+                cmd.Parameters.Add("@BioDataANSII1", MySql.Data.MySqlClient.MySqlDbType.Blob).Value = BioDataANSII1
+                cmd.Parameters.Add("@BioDataISO2", MySql.Data.MySqlClient.MySqlDbType.Blob).Value = BioDataISO2
+                cmd.Parameters.Add("@BioDataANSII2", MySql.Data.MySqlClient.MySqlDbType.Blob).Value = BioDataANSII2
+                cmd.Parameters.Add("@BioDataISO3", MySql.Data.MySqlClient.MySqlDbType.Blob).Value = BioDataISO3
+                cmd.Parameters.Add("@BioDataANSII3", MySql.Data.MySqlClient.MySqlDbType.Blob).Value = BioDataANSII3
+                cmd.Parameters.Add("@BioDataISO4", MySql.Data.MySqlClient.MySqlDbType.Blob).Value = BioDataISO4
+                cmd.Parameters.Add("@BioDataANSII4", MySql.Data.MySqlClient.MySqlDbType.Blob).Value = BioDataANSII4
+                cmd.Parameters.Add("@BioDataISO5", MySql.Data.MySqlClient.MySqlDbType.Blob).Value = BioDataISO5
+                cmd.Parameters.Add("@BioDataANSII5", MySql.Data.MySqlClient.MySqlDbType.Blob).Value = BioDataANSII5
+                cmd.Parameters.Add("@username", MySql.Data.MySqlClient.MySqlDbType.VarChar).Value = username
+                cmd.ExecuteNonQuery()
+            End Using
+            conn.Close()
         End Using
-        conn.Close()
     End Sub
     Public Shared Sub UpdateExistingCustdata(ByVal acc_no As String, ByVal app_code As String, ByVal BioDataISO1() As Byte, ByVal BioDataANSII1 As Byte(), ByVal BioDataISO2() As Byte, ByVal BioDataANSII2() As Byte, ByVal BioDataISO3() As Byte, ByVal BioDataANSII3() As Byte, ByVal BioDataISO4() As Byte, ByVal BioDataANSII4() As Byte, ByVal BioDataISO5() As Byte, ByVal BioDataANSII5() As Byte, ByVal updt As Date)
         Dim strCon As String
@@ -116,25 +117,26 @@ Public Class DBClass
         End Using
 
         strCon = DecryptText(encryptedText, passwordInput)
-        Dim conn As New MySql.Data.MySqlClient.MySqlConnection(strCon)
-        conn.Open()
-        Using cmd As New MySqlCommand("update cust_bio_matric SET  BioDataANSII1=@BioDataANSII1,BioDataISO1 = @BioDataISO1,BioDataANSII2=@BioDataANSII2,BioDataISO2 = @BioDataISO2,BioDataANSII3=@BioDataANSII3,BioDataISO3 = @BioDataISO3,BioDataANSII4=@BioDataANSII4,BioDataISO4 = @BioDataISO4,BioDataANSII5=@BioDataANSII5,BioDataISO5 = @BioDataISO5,update_dt=@updt where acc_no =@acc_no and app_code=@app_code", conn)
-            cmd.Parameters.Add("@BioDataISO1", MySql.Data.MySqlClient.MySqlDbType.Blob).Value = BioDataISO1
-            cmd.Parameters.Add("@BioDataANSII1", MySql.Data.MySqlClient.MySqlDbType.Blob).Value = BioDataANSII1
-            cmd.Parameters.Add("@BioDataISO2", MySql.Data.MySqlClient.MySqlDbType.Blob).Value = BioDataISO2
-            cmd.Parameters.Add("@BioDataANSII2", MySql.Data.MySqlClient.MySqlDbType.Blob).Value = BioDataANSII2
-            cmd.Parameters.Add("@BioDataISO3", MySql.Data.MySqlClient.MySqlDbType.Blob).Value = BioDataISO3
-            cmd.Parameters.Add("@BioDataANSII3", MySql.Data.MySqlClient.MySqlDbType.Blob).Value = BioDataANSII3
-            cmd.Parameters.Add("@BioDataISO4", MySql.Data.MySqlClient.MySqlDbType.Blob).Value = BioDataISO4
-            cmd.Parameters.Add("@BioDataANSII4", MySql.Data.MySqlClient.MySqlDbType.Blob).Value = BioDataANSII4
-            cmd.Parameters.Add("@BioDataISO5", MySql.Data.MySqlClient.MySqlDbType.Blob).Value = BioDataISO5
-            cmd.Parameters.Add("@BioDataANSII5", MySql.Data.MySqlClient.MySqlDbType.Blob).Value = BioDataANSII5
-            cmd.Parameters.Add("@acc_no", MySql.Data.MySqlClient.MySqlDbType.VarChar).Value = acc_no.ToString
-            cmd.Parameters.Add("@app_code", MySql.Data.MySqlClient.MySqlDbType.VarChar).Value = app_code.ToString
-            cmd.Parameters.Add("@updt", MySql.Data.MySqlClient.MySqlDbType.Date).Value = updt.ToString("yyyy-MM-dd")
-            cmd.ExecuteNonQuery()
+        Using conn As New MySql.Data.MySqlClient.MySqlConnection(strCon)
+            conn.Open()
+            Using cmd As New MySqlCommand("update cust_bio_matric SET  BioDataANSII1=@BioDataANSII1,BioDataISO1 = @BioDataISO1,BioDataANSII2=@BioDataANSII2,BioDataISO2 = @BioDataISO2,BioDataANSII3=@BioDataANSII3,BioDataISO3 = @BioDataISO3,BioDataANSII4=@BioDataANSII4,BioDataISO4 = @BioDataISO4,BioDataANSII5=@BioDataANSII5,BioDataISO5 = @BioDataISO5,update_dt=@updt where acc_no =@acc_no and app_code=@app_code", conn)
+                cmd.Parameters.Add("@BioDataISO1", MySql.Data.MySqlClient.MySqlDbType.Blob).Value = BioDataISO1
+                cmd.Parameters.Add("@BioDataANSII1", MySql.Data.MySqlClient.MySqlDbType.Blob).Value = BioDataANSII1
+                cmd.Parameters.Add("@BioDataISO2", MySql.Data.MySqlClient.MySqlDbType.Blob).Value = BioDataISO2
+                cmd.Parameters.Add("@BioDataANSII2", MySql.Data.MySqlClient.MySqlDbType.Blob).Value = BioDataANSII2
+                cmd.Parameters.Add("@BioDataISO3", MySql.Data.MySqlClient.MySqlDbType.Blob).Value = BioDataISO3
+                cmd.Parameters.Add("@BioDataANSII3", MySql.Data.MySqlClient.MySqlDbType.Blob).Value = BioDataANSII3
+                cmd.Parameters.Add("@BioDataISO4", MySql.Data.MySqlClient.MySqlDbType.Blob).Value = BioDataISO4
+                cmd.Parameters.Add("@BioDataANSII4", MySql.Data.MySqlClient.MySqlDbType.Blob).Value = BioDataANSII4
+                cmd.Parameters.Add("@BioDataISO5", MySql.Data.MySqlClient.MySqlDbType.Blob).Value = BioDataISO5
+                cmd.Parameters.Add("@BioDataANSII5", MySql.Data.MySqlClient.MySqlDbType.Blob).Value = BioDataANSII5
+                cmd.Parameters.Add("@acc_no", MySql.Data.MySqlClient.MySqlDbType.VarChar).Value = acc_no.ToString
+                cmd.Parameters.Add("@app_code", MySql.Data.MySqlClient.MySqlDbType.VarChar).Value = app_code.ToString
+                cmd.Parameters.Add("@updt", MySql.Data.MySqlClient.MySqlDbType.Date).Value = updt.ToString("yyyy-MM-dd")
+                cmd.ExecuteNonQuery()
+            End Using
+            conn.Close()
         End Using
-        conn.Close()
     End Sub
     Public Shared Sub insertNewUserdata(ByVal acc_no As String, ByVal app_code As String, ByVal BioDataISO1() As Byte, ByVal BioDataANSII1 As Byte(), ByVal BioDataISO2() As Byte, ByVal BioDataANSII2() As Byte, ByVal BioDataISO3() As Byte, ByVal BioDataANSII3() As Byte, ByVal BioDataISO4() As Byte, ByVal BioDataANSII4() As Byte, ByVal BioDataISO5() As Byte, ByVal BioDataANSII5() As Byte, ByVal updt As Date)
         Dim strCon As String
@@ -150,26 +152,27 @@ Public Class DBClass
         End Using
 
         strCon = DecryptText(encryptedText, passwordInput)
-        Dim conn As New MySql.Data.MySqlClient.MySqlConnection(strCon)
-        conn.Open()
-        Using sqlcmd As New MySQL.Data.MySqlClient.MySqlCommand("INSERT INTO `cust_bio_matric`( `acc_no`, `app_code`, `BioDataISO1`, `BioDataISO2`, `BioDataISO3`, `BioDataISO4`, `BioDataISO5`, `BioDataANSII1`, `BioDataANSII2`, `BioDataANSII3`, `BioDataANSII4`, `BioDataANSII5`, `update_dt`) VALUES(@acc_no,@app_code,@BioDataISO1,@BioDataISO2,@BioDataISO3,@BioDataISO4,@BioDataISO5,@BioDataANSII1,@BioDataANSII2,@BioDataANSII3,@BioDataANSII4,@BioDataANSII5,@updt)", conn)
+        Using conn As New MySql.Data.MySqlClient.MySqlConnection(strCon)
+            conn.Open()
+            Using sqlcmd As New MySQL.Data.MySqlClient.MySqlCommand("INSERT INTO `cust_bio_matric`( `acc_no`, `app_code`, `BioDataISO1`, `BioDataISO2`, `BioDataISO3`, `BioDataISO4`, `BioDataISO5`, `BioDataANSII1`, `BioDataANSII2`, `BioDataANSII3`, `BioDataANSII4`, `BioDataANSII5`, `update_dt`) VALUES(@acc_no,@app_code,@BioDataISO1,@BioDataISO2,@BioDataISO3,@BioDataISO4,@BioDataISO5,@BioDataANSII1,@BioDataANSII2,@BioDataANSII3,@BioDataANSII4,@BioDataANSII5,@updt)", conn)
 
-            sqlcmd.Parameters.Add("@BioDataISO1", MySql.Data.MySqlClient.MySqlDbType.Blob).Value = BioDataISO1
-            sqlcmd.Parameters.Add("@BioDataANSII1", MySql.Data.MySqlClient.MySqlDbType.Blob).Value = BioDataANSII1
-            sqlcmd.Parameters.Add("@BioDataISO2", MySql.Data.MySqlClient.MySqlDbType.Blob).Value = BioDataISO2
-            sqlcmd.Parameters.Add("@BioDataANSII2", MySql.Data.MySqlClient.MySqlDbType.Blob).Value = BioDataANSII2
-            sqlcmd.Parameters.Add("@BioDataISO3", MySql.Data.MySqlClient.MySqlDbType.Blob).Value = BioDataISO3
-            sqlcmd.Parameters.Add("@BioDataANSII3", MySql.Data.MySqlClient.MySqlDbType.Blob).Value = BioDataANSII3
-            sqlcmd.Parameters.Add("@BioDataISO4", MySql.Data.MySqlClient.MySqlDbType.Blob).Value = BioDataISO4
-            sqlcmd.Parameters.Add("@BioDataANSII4", MySql.Data.MySqlClient.MySqlDbType.Blob).Value = BioDataANSII4
-            sqlcmd.Parameters.Add("@BioDataISO5", MySql.Data.MySqlClient.MySqlDbType.Blob).Value = BioDataISO5
-            sqlcmd.Parameters.Add("@BioDataANSII5", MySql.Data.MySqlClient.MySqlDbType.Blob).Value = BioDataANSII5
-            sqlcmd.Parameters.Add("@acc_no", MySql.Data.MySqlClient.MySqlDbType.VarChar).Value = acc_no.ToString
-            sqlcmd.Parameters.Add("@app_code", MySql.Data.MySqlClient.MySqlDbType.VarChar).Value = app_code.ToString
-            sqlcmd.Parameters.Add("@updt", MySql.Data.MySqlClient.MySqlDbType.Date).Value = updt.ToString("yyyy-MM-dd")
-            sqlcmd.ExecuteNonQuery()
+                sqlcmd.Parameters.Add("@BioDataISO1", MySql.Data.MySqlClient.MySqlDbType.Blob).Value = BioDataISO1
+                sqlcmd.Parameters.Add("@BioDataANSII1", MySql.Data.MySqlClient.MySqlDbType.Blob).Value = BioDataANSII1
+                sqlcmd.Parameters.Add("@BioDataISO2", MySql.Data.MySqlClient.MySqlDbType.Blob).Value = BioDataISO2
+                sqlcmd.Parameters.Add("@BioDataANSII2", MySql.Data.MySqlClient.MySqlDbType.Blob).Value = BioDataANSII2
+                sqlcmd.Parameters.Add("@BioDataISO3", MySql.Data.MySqlClient.MySqlDbType.Blob).Value = BioDataISO3
+                sqlcmd.Parameters.Add("@BioDataANSII3", MySql.Data.MySqlClient.MySqlDbType.Blob).Value = BioDataANSII3
+                sqlcmd.Parameters.Add("@BioDataISO4", MySql.Data.MySqlClient.MySqlDbType.Blob).Value = BioDataISO4
+                sqlcmd.Parameters.Add("@BioDataANSII4", MySql.Data.MySqlClient.MySqlDbType.Blob).Value = BioDataANSII4
+                sqlcmd.Parameters.Add("@BioDataISO5", MySql.Data.MySqlClient.MySqlDbType.Blob).Value = BioDataISO5
+                sqlcmd.Parameters.Add("@BioDataANSII5", MySql.Data.MySqlClient.MySqlDbType.Blob).Value = BioDataANSII5
+                sqlcmd.Parameters.Add("@acc_no", MySql.Data.MySqlClient.MySqlDbType.VarChar).Value = acc_no.ToString
+                sqlcmd.Parameters.Add("@app_code", MySql.Data.MySqlClient.MySqlDbType.VarChar).Value = app_code.ToString
+                sqlcmd.Parameters.Add("@updt", MySql.Data.MySqlClient.MySqlDbType.Date).Value = updt.ToString("yyyy-MM-dd")
+                sqlcmd.ExecuteNonQuery()
+            End Using
+            conn.Close()
         End Using
-        conn.Close()
     End Sub
     Public Shared Function GetAllUserdata() As List(Of UserData)
         Dim userList As New List(Of UserData)
@@ -186,31 +189,32 @@ Public Class DBClass
         End Using
 
         strcon = DecryptText(encryptedText, passwordInput)
-        Dim conn As New MySql.Data.MySqlClient.MySqlConnection(strcon)
-        conn.Open()
+        Using conn As New MySql.Data.MySqlClient.MySqlConnection(strcon)
+            conn.Open()
 
-        Dim sqlcmd = New MySQL.Data.MySqlClient.MySqlCommand("select * from user_acc ", conn)
-        Dim sdr = sqlcmd.ExecuteReader()
-        If sdr.HasRows Then
+            Dim sqlcmd = New MySQL.Data.MySqlClient.MySqlCommand("select * from user_acc ", conn)
+            Dim sdr = sqlcmd.ExecuteReader()
+            If sdr.HasRows Then
 
-            While sdr.Read()
-                Dim UserDatas As New UserData()
-                UserDatas.ID = Convert.ToInt32(sdr.Item("no").ToString)
-                UserDatas.FullName = sdr.Item("username").ToString
-                UserDatas.BioDataISO1 = TryCast(sdr.Item("BioDataISO1"), Byte())
-                UserDatas.BioDataISO2 = TryCast(sdr.Item("BioDataISO2"), Byte())
-                UserDatas.BioDataISO3 = TryCast(sdr.Item("BioDataISO3"), Byte())
-                UserDatas.BioDataISO4 = TryCast(sdr.Item("BioDataISO4"), Byte())
-                UserDatas.BioDataISO5 = TryCast(sdr.Item("BioDataISO5"), Byte())
-                UserDatas.BioDataANSII1 = TryCast(sdr.Item("BioDataANSII1"), Byte())
-                UserDatas.BioDataANSII2 = TryCast(sdr.Item("BioDataANSII2"), Byte())
-                UserDatas.BioDataANSII3 = TryCast(sdr.Item("BioDataANSII3"), Byte())
-                UserDatas.BioDataANSII4 = TryCast(sdr.Item("BioDataANSII4"), Byte())
-                UserDatas.BioDataANSII5 = TryCast(sdr.Item("BioDataANSII5"), Byte())
-                userList.Add(UserDatas)
-            End While
-        End If
-        conn.Close()
+                While sdr.Read()
+                    Dim UserDatas As New UserData()
+                    UserDatas.ID = Convert.ToInt32(sdr.Item("no").ToString)
+                    UserDatas.FullName = sdr.Item("username").ToString
+                    UserDatas.BioDataISO1 = TryCast(sdr.Item("BioDataISO1"), Byte())
+                    UserDatas.BioDataISO2 = TryCast(sdr.Item("BioDataISO2"), Byte())
+                    UserDatas.BioDataISO3 = TryCast(sdr.Item("BioDataISO3"), Byte())
+                    UserDatas.BioDataISO4 = TryCast(sdr.Item("BioDataISO4"), Byte())
+                    UserDatas.BioDataISO5 = TryCast(sdr.Item("BioDataISO5"), Byte())
+                    UserDatas.BioDataANSII1 = TryCast(sdr.Item("BioDataANSII1"), Byte())
+                    UserDatas.BioDataANSII2 = TryCast(sdr.Item("BioDataANSII2"), Byte())
+                    UserDatas.BioDataANSII3 = TryCast(sdr.Item("BioDataANSII3"), Byte())
+                    UserDatas.BioDataANSII4 = TryCast(sdr.Item("BioDataANSII4"), Byte())
+                    UserDatas.BioDataANSII5 = TryCast(sdr.Item("BioDataANSII5"), Byte())
+                    userList.Add(UserDatas)
+                End While
+            End If
+            conn.Close()
+        End Using
         Return userList
     End Function
 
