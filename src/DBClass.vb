@@ -625,12 +625,9 @@ Public Class DBClass
     Public Sub photofetch(ByVal PbPicture As PictureBox, ByVal code As String, ByVal acc_no As String, ByVal table As String)
         Try
             DBConnection()
-            Dim selescom_sch As New MySqlDataAdapter
-            selescom_sch.SelectCommand = cmd
             Dim dt As New DataTable
-            selescom_sch = New MySqlDataAdapter("select photo from " & table & " where code=@code AND PHOTO<>''", conn)
+            Dim selescom_sch As New MySqlDataAdapter("select photo from " & table & " where code=@code AND PHOTO<>''", conn)
             selescom_sch.SelectCommand.Parameters.AddWithValue("@code", code.ToString)
-            Dim scom_s_sch As New MySqlCommandBuilder(selescom_sch)
             selescom_sch.Fill(dt)
             Dim photstr As String = dt.Rows(0)("photo")
             Dim file As String = "p:\" & photstr
@@ -644,13 +641,10 @@ Public Class DBClass
     Public Sub othfetch(ByVal PbPicture As PictureBox, ByVal code As String, ByVal acc_no As String, ByVal table As String, ByVal tablec As String)
         Try
             DBConnection()
-            Dim selescom_sch As New MySqlDataAdapter
-            selescom_sch.SelectCommand = cmd
 
             Dim dt As New DataTable
-            selescom_sch = New MySqlDataAdapter("select " & tablec & " from " & table & " where code=@code and " & tablec & "<>''", conn)
+            Dim selescom_sch As New MySqlDataAdapter("select " & tablec & " from " & table & " where code=@code and " & tablec & "<>''", conn)
             selescom_sch.SelectCommand.Parameters.AddWithValue("@code", code.ToString)
-            Dim scom_s_sch As New MySqlCommandBuilder(selescom_sch)
             selescom_sch.Fill(dt)
 
             Dim photstr As String = dt.Rows(0)(tablec)
@@ -665,13 +659,10 @@ Public Class DBClass
     Public Sub signfetch(ByVal PbPicture As PictureBox, ByVal code As String, ByVal acc_no As String, ByVal table As String)
         Try
             DBConnection()
-            Dim selescom_sch As New MySqlDataAdapter
-            selescom_sch.SelectCommand = cmd
 
             Dim dt As New DataTable
-            selescom_sch = New MySqlDataAdapter("select sign from " & table & " where code=@code and sign<>''", conn)
+            Dim selescom_sch As New MySqlDataAdapter("select sign from " & table & " where code=@code and sign<>''", conn)
             selescom_sch.SelectCommand.Parameters.AddWithValue("@code", code.ToString)
-            Dim scom_s_sch As New MySqlCommandBuilder(selescom_sch)
             selescom_sch.Fill(dt)
 
             Dim photstr As String = dt.Rows(0)("sign")
@@ -686,12 +677,9 @@ Public Class DBClass
     Public Sub photofetch_user(ByVal PbPicture As PictureBox, ByVal code As String, ByVal acc_no As String, ByVal table As String)
         Try
             DBConnection()
-            Dim selescom_sch As New MySqlDataAdapter
-            selescom_sch.SelectCommand = cmd
             Dim dt As New DataTable
-            selescom_sch = New MySqlDataAdapter("select photo from " & table & " where emp_id=@code AND PHOTO<>''", conn)
+            Dim selescom_sch As New MySqlDataAdapter("select photo from " & table & " where emp_id=@code AND PHOTO<>''", conn)
             selescom_sch.SelectCommand.Parameters.AddWithValue("@code", code.ToString)
-            Dim scom_s_sch As New MySqlCommandBuilder(selescom_sch)
             selescom_sch.Fill(dt)
             Dim photstr As String = dt.Rows(0)("photo")
             Dim file As String = "p:\" & photstr
@@ -705,12 +693,9 @@ Public Class DBClass
     Public Sub photofetch_shg(ByVal PbPicture As PictureBox, ByVal code As String, ByVal acc_no As String, ByVal table As String)
         Try
             DBConnection()
-            Dim selescom_sch As New MySqlDataAdapter
-            selescom_sch.SelectCommand = cmd
             Dim dt As New DataTable
-            selescom_sch = New MySqlDataAdapter("select photo from " & table & " where cif_no=@code AND PHOTO<>''", conn)
+            Dim selescom_sch As New MySqlDataAdapter("select photo from " & table & " where cif_no=@code AND PHOTO<>''", conn)
             selescom_sch.SelectCommand.Parameters.AddWithValue("@code", code.ToString)
-            Dim scom_s_sch As New MySqlCommandBuilder(selescom_sch)
             selescom_sch.Fill(dt)
             Dim photstr As String = dt.Rows(0)("photo")
             Dim file As String = "p:\" & photstr
@@ -724,13 +709,10 @@ Public Class DBClass
     Public Sub signfetch_shg(ByVal PbPicture As PictureBox, ByVal code As String, ByVal acc_no As String, ByVal table As String)
         Try
             DBConnection()
-            Dim selescom_sch As New MySqlDataAdapter
-            selescom_sch.SelectCommand = cmd
 
             Dim dt As New DataTable
-            selescom_sch = New MySqlDataAdapter("select sign from " & table & " where cif_no=@code and sign<>''", conn)
+            Dim selescom_sch As New MySqlDataAdapter("select sign from " & table & " where cif_no=@code and sign<>''", conn)
             selescom_sch.SelectCommand.Parameters.AddWithValue("@code", code.ToString)
-            Dim scom_s_sch As New MySqlCommandBuilder(selescom_sch)
             selescom_sch.Fill(dt)
 
             Dim photstr As String = dt.Rows(0)("sign")
