@@ -154,7 +154,7 @@ Public Class DBClass
         strCon = DecryptText(encryptedText, passwordInput)
         Using conn As New MySql.Data.MySqlClient.MySqlConnection(strCon)
             conn.Open()
-            Using sqlcmd As New MySQL.Data.MySqlClient.MySqlCommand("INSERT INTO `cust_bio_matric`( `acc_no`, `app_code`, `BioDataISO1`, `BioDataISO2`, `BioDataISO3`, `BioDataISO4`, `BioDataISO5`, `BioDataANSII1`, `BioDataANSII2`, `BioDataANSII3`, `BioDataANSII4`, `BioDataANSII5`, `update_dt`) VALUES(@acc_no,@app_code,@BioDataISO1,@BioDataISO2,@BioDataISO3,@BioDataISO4,@BioDataISO5,@BioDataANSII1,@BioDataANSII2,@BioDataANSII3,@BioDataANSII4,@BioDataANSII5,@updt)", conn)
+            Using sqlcmd As New MySql.Data.MySqlClient.MySqlCommand("INSERT INTO `cust_bio_matric`( `acc_no`, `app_code`, `BioDataISO1`, `BioDataISO2`, `BioDataISO3`, `BioDataISO4`, `BioDataISO5`, `BioDataANSII1`, `BioDataANSII2`, `BioDataANSII3`, `BioDataANSII4`, `BioDataANSII5`, `update_dt`) VALUES(@acc_no,@app_code,@BioDataISO1,@BioDataISO2,@BioDataISO3,@BioDataISO4,@BioDataISO5,@BioDataANSII1,@BioDataANSII2,@BioDataANSII3,@BioDataANSII4,@BioDataANSII5,@updt)", conn)
 
                 sqlcmd.Parameters.Add("@BioDataISO1", MySql.Data.MySqlClient.MySqlDbType.Blob).Value = BioDataISO1
                 sqlcmd.Parameters.Add("@BioDataANSII1", MySql.Data.MySqlClient.MySqlDbType.Blob).Value = BioDataANSII1
@@ -192,7 +192,7 @@ Public Class DBClass
         Using conn As New MySql.Data.MySqlClient.MySqlConnection(strcon)
             conn.Open()
 
-            Dim sqlcmd = New MySQL.Data.MySqlClient.MySqlCommand("select * from user_acc ", conn)
+            Dim sqlcmd = New MySql.Data.MySqlClient.MySqlCommand("select * from user_acc ", conn)
             Dim sdr = sqlcmd.ExecuteReader()
             If sdr.HasRows Then
 
