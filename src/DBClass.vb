@@ -755,13 +755,13 @@ Public Class DBClass
                 cmd.Transaction = tx
                 Return
             End If
-            If cmdUpper = "COMMIT" OrElse cmdUpper.StartsWith("COMMIT") Then
+            If cmdUpper.StartsWith("COMMIT") Then
                 If inTxn AndAlso tx IsNot Nothing Then tx.Commit()
                 tx = Nothing : inTxn = False
                 If conn.State = ConnectionState.Open Then conn.Close()
                 Return
             End If
-            If cmdUpper = "ROLLBACK" OrElse cmdUpper.StartsWith("ROLLBACK") Then
+            If cmdUpper.StartsWith("ROLLBACK") Then
                 If inTxn AndAlso tx IsNot Nothing Then tx.Rollback()
                 tx = Nothing : inTxn = False
                 If conn.State = ConnectionState.Open Then conn.Close()
