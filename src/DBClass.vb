@@ -565,11 +565,11 @@ Public Class DBClass
             FileSize = fs.Length
             Dim mycomm As New MySqlCommand
             fs.Close()
-            Dim insertstatement = "update " & table & " set photo =@File,acc_no=@acc_no where app_code=@app_code"
+            Dim update_statement = "update " & table & " set photo =@File,acc_no=@acc_no where app_code=@app_code"
             Try
                 conn.Open()
                 With mycomm
-                    .CommandText = insertstatement
+                    .CommandText = update_statement
                     .Connection = conn
                     .Parameters.AddWithValue("@FileName", filename)
                     .Parameters.AddWithValue("@FileSize", FileSize)
@@ -599,11 +599,11 @@ Public Class DBClass
             FileSize = fs.Length
             Dim mycomm As New MySqlCommand
             fs.Close()
-            Dim insertstatement = "update " & table & " set sign =@File,acc_no=@acc_no where app_code=@app_code"
+            Dim update_statement = "update " & table & " set sign =@File,acc_no=@acc_no where app_code=@app_code"
             Try
                 conn.Open()
                 With mycomm
-                    .CommandText = insertstatement
+                    .CommandText = update_statement
                     .Connection = conn
                     .Parameters.AddWithValue("@FileName", filename)
                     .Parameters.AddWithValue("@FileSize", FileSize)
