@@ -343,16 +343,11 @@ Public Class DBClass
 
     Public Function data(ByVal sql As String) As DataSet
         If resp = 1 Then Exit Function
-        Try
-            execute(sql)
-            ds = New DataSet
-            da.SelectCommand = cmd
-            resp = 0
-            da.Fill(ds)
-            Return ds
-        Catch ex As Exception
-            Throw
-        End Try
+        execute(sql)
+        ds = New DataSet
+        da.SelectCommand = cmd
+        resp = 0
+        da.Fill(ds)
         Return ds
     End Function
 
